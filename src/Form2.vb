@@ -172,6 +172,7 @@ Public Class Form2
                 comando.Parameters.Add("@FileName", OleDbType.VarChar).Value = nomeImagem
                 comando.ExecuteNonQuery()
                 MessageBox.Show("Imagem deletada com sucesso !", "Álbum de Fotos", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                conn.Close()
 
                 carregaImagens()
             End If
