@@ -1,0 +1,1 @@
+CREATE TABLE Fotos (id INTEGER PRIMARY KEY AUTOINCREMENT, imagem BLOB, tamanho INTEGER, tipo TEXT, data DATETIME, mensagem TEXT);
