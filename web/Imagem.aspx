@@ -1,0 +1,1 @@
+<%@ Page Language="C#" Inherits="Album_Fotos.Imagem" %>
