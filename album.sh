@@ -7,7 +7,7 @@ cd "$(dirname "$0")"
 
 install() {
     local missing=()
-    for p in mono-complete mono-fastcgi-server4 nginx xvfb sqlite3; do
+    for p in mono-complete mono-fastcgi-server4 nginx xvfb sqlite3 curl; do
         dpkg -s "$p" >/dev/null 2>&1 || missing+=("$p")
     done
     if [ ${#missing[@]} -gt 0 ]; then
@@ -31,9 +31,13 @@ web() {
     dotnet build stubs/SqlServer/SqlServer.csproj
     mkdir -p web/App_Data
     [ -f web/App_Data/Fotos.db ] || sqlite3 web/App_Data/Fotos.db < web/Fotos.sql
-    mono stubs/SqlServer/bin/SqlServer.exe web/App_Data/Fotos.db 1433 &
-    fastcgi-mono-server4 /applications=/:"$PWD/web/" /socket=tcp:127.0.0.1:9000 >/dev/null &
+    mono stubs/SqlServer/bin/SqlServer.exe web/App_Data/Fotos.db 1433 >web/App_Data/sqlserver.log 2>&1 &
+    fastcgi-mono-server4 /applications=/:"$PWD/web/" /socket=tcp:127.0.0.1:9000 >web/App_Data/fastcgi.log 2>&1 &
     nginx -p "$PWD/web/" -c nginx.conf
+    for _ in $(seq 60); do
+        curl -sf -o /dev/null http://127.0.0.1:8080/Default.aspx && break
+        sleep 1
+    done
     echo "Web album: http://127.0.0.1:8080/Default.aspx"
 }
 
