@@ -81,6 +81,7 @@ Public Class Form2
                     ' which holds 1000 bytes. CInt limits the file to 2 GB.
                     Dim imagem(CInt(fs.Length - 1)) As Byte
                     br.Read(imagem, 0, CInt(fs.Length))
+                    br.Close()
                     ' OLE DB parameters are matched by position, not by name, so they must be
                     ' added in the order of the "?" marks.
                     Dim strSQL As String = "INSERT INTO Images (Filename,Photo) VALUES (?,?)"
@@ -235,7 +236,9 @@ Public Class Form2
             If (fullfotoData.Length > 0) Then
                 Dim stream As New MemoryStream(fullfotoData, True)
                 stream.Write(fullfotoData, 0, fullfotoData.Length)
-                AjustarEscala(New Bitmap(stream))
+                Using imagem As New Bitmap(stream)
+                    AjustarEscala(imagem)
+                End Using
                 stream.Close()
             End If
         Catch ex As System.Exception

@@ -59,10 +59,12 @@ namespace Album_Fotos {
         
         protected void btnEnviar_Click(object sender, EventArgs e) {
             // PostedFile is null-checked before FileName is read, and cusVal.IsValid is read only
-            // after that check passes.
+            // after that check passes. DateTime.TryParse uses the current culture, matching
+            // ToShortDateString in calFoto_SelectionChanged; an empty or malformed date is refused.
             if (((fupFoto.PostedFile != null) 
                         && ((string.IsNullOrEmpty(fupFoto.PostedFile.FileName) == false) 
-                        && (cusVal.IsValid == true)))) {
+                        && (cusVal.IsValid == true)
+                        && DateTime.TryParse(txtData.Text, out DateTime data)))) {
                 // Buffer is sized from ContentLength, so a zero-byte upload yields an empty array
                 // that is still inserted.
                 byte[] img = new Byte[fupFoto.PostedFile.ContentLength];
@@ -79,9 +81,7 @@ namespace Album_Fotos {
                 // Type is derived from the file name, not the content: "a.JPG" stores "image/jpeg"
                 // and "b.png" stores "image/png".
                 myCommand.Parameters.AddWithValue("@tipo", ((String)(TipoImagem(fupFoto.PostedFile.FileName))));
-                // DateTime.Parse uses the current culture, matching ToShortDateString in
-                // calFoto_SelectionChanged; an empty or malformed date throws here.
-                myCommand.Parameters.AddWithValue("@data", DateTime.Parse(txtData.Text));
+                myCommand.Parameters.AddWithValue("@data", data);
                 myCommand.Parameters.AddWithValue("@mensagem", txtMensagem.Text);
                 // The using block disposes the connection even when ExecuteNonQuery throws.
                 using (cn) {

@@ -41,13 +41,14 @@ public class SiteTests
         return "\"" + name + "\"";
     }
 
-    // Picks the first day on calFoto, then posts the form with the file; gives the answer and the date.
-    Tuple<string, DateTime> Enviar(string arquivo, byte[] bytes)
+    // Picks the first day on calFoto, then posts the form with the file and that date, or the given
+    // one; gives the answer and the picked date.
+    Tuple<string, DateTime> Enviar(string arquivo, byte[] bytes, string data = null)
     {
         string pagina = Get("Incluir.aspx");
         string dia = Regex.Match(pagina, "__doPostBack\\('calFoto','(\\d+)'\\)").Groups[1].Value;
         pagina = Post("Incluir.aspx", pagina, new Dictionary<string, string> { { "__EVENTTARGET", "calFoto" }, { "__EVENTARGUMENT", dia } }).Content.ReadAsStringAsync().Result;
-        string data = Regex.Match(pagina, "value=\"([^\"]*)\" name=\"txtData\"").Groups[1].Value;
+        data = data ?? Regex.Match(pagina, "value=\"([^\"]*)\" name=\"txtData\"").Groups[1].Value;
         var campos = new Dictionary<string, string> { { "txtMensagem", mensagem }, { "txtData", data }, { "btnEnviar", "Enviar" } };
         string resposta = Post("Incluir.aspx", pagina, campos, arquivo, bytes).Content.ReadAsStringAsync().Result;
         return Tuple.Create(resposta, new DateTime(2000, 1, 1).AddDays(int.Parse(dia)));
@@ -114,10 +115,11 @@ public class SiteTests
     }
 
     [Fact]
-    public void W2_Upload_refuses_another_extension_or_no_file()
+    public void W2_Upload_refuses_another_extension_no_file_or_no_date()
     {
         Assert.Contains("Informações inválidas...", Enviar("nota.txt", Png).Item1);
         Assert.Contains("Informações inválidas...", Enviar("", null).Item1);
+        Assert.Contains("Informações inválidas...", Enviar("praia.png", Png, "").Item1);
         Assert.Empty(Fotos());
     }
 
