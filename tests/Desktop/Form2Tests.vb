@@ -9,7 +9,9 @@ Public Class Form2Tests
     Implements IDisposable
 
     Private ReadOnly dados As String = Replace(Application.StartupPath, "bin", "") & "AlbumFotos.mdb"
-    Private ReadOnly figura As String = Path.Combine(Path.GetTempPath(), "album-teste.bmp")
+    ' Mono's file dialog opens in the picture's folder and makes thumbnails of the images there on
+    ' another thread; closing it meanwhile can hang. The picture's folder holds no file named as an image.
+    Private ReadOnly figura As String = Path.Combine(Path.GetTempPath(), "album-teste", "figura")
     Private ReadOnly mensagens As New List(Of String)
     Private respondedor As Timer
     ' The answer to a dialog that is not a message box (InputBox, OpenFileDialog).
@@ -18,6 +20,7 @@ Public Class Form2Tests
 
     Public Sub New()
         File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "src", "AlbumFotos.mdb"), dados, True)
+        Directory.CreateDirectory(Path.GetDirectoryName(figura))
         Using imagem As New Bitmap(7, 5)
             imagem.Save(figura, ImageFormat.Bmp)
         End Using
