@@ -11,7 +11,7 @@ namespace Album_Fotos {
         
         protected void Page_Load(object sender, EventArgs e) {
             // With no id in the query string the response body stays empty.
-            if ((string.IsNullOrEmpty(Request.QueryString["id"]) == false)) {
+            if (string.IsNullOrEmpty(Request.QueryString["id"]) == false) {
                 using (SqlConnection connection = new SqlConnection(System.Configuration.ConfigurationManager.ConnectionStrings["ConexaoSQLFotos"].ConnectionString)) {
                     using (SqlCommand command = new SqlCommand("SELECT * FROM Fotos WHERE id=@ImgId", connection)) {
                         command.CommandType = CommandType.Text;
@@ -20,7 +20,7 @@ namespace Album_Fotos {
                         SqlDataReader dr = command.ExecuteReader();
                         // Only the first matching row is written; an unknown id writes nothing.
                         if (dr.Read()) {
-                            byte[] bytes = ((byte[])(dr["imagem"]));
+                            byte[] bytes = (byte[])dr["imagem"];
                             // The stored type goes through TipoResposta before it becomes the
                             // Content-Type.
                             Response.ContentType = TipoResposta(dr["tipo"].ToString());
@@ -39,8 +39,8 @@ namespace Album_Fotos {
         /// application/octet-stream, so "image/svg+xml" becomes a download.
         /// </summary>
         private static string TipoResposta(string tipo) {
-            if ((tipo.StartsWith("image/", StringComparison.OrdinalIgnoreCase) 
-                        && (tipo.IndexOf("svg", StringComparison.OrdinalIgnoreCase) < 0))) {
+            if (tipo.StartsWith("image/", StringComparison.OrdinalIgnoreCase)
+                        && tipo.IndexOf("svg", StringComparison.OrdinalIgnoreCase) < 0) {
                 return tipo;
             }
             return "application/octet-stream";

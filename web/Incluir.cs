@@ -45,12 +45,12 @@ namespace Album_Fotos {
                     "bmp"};
             args.IsValid = false;
             string name = fupFoto.PostedFile.FileName;
-            if ((string.IsNullOrEmpty(name) == false)) {
+            if (string.IsNullOrEmpty(name) == false) {
                 // With no dot, LastIndexOf gives -1, so the whole name is compared: "jpg" with no
                 // dot would pass.
-                string extensao = name.Substring((name.LastIndexOf('.') + 1)).ToLower();
-                for (int i = 0; (i < extensoes.Length); i++) {
-                    if ((extensao == extensoes[i])) {
+                string extensao = name.Substring(name.LastIndexOf('.') + 1).ToLower();
+                for (int i = 0; i < extensoes.Length; i++) {
+                    if (extensao == extensoes[i]) {
                         args.IsValid = true;
                     }
                 }
@@ -61,15 +61,14 @@ namespace Album_Fotos {
             // PostedFile is null-checked before FileName is read, and cusVal.IsValid is read only
             // after that check passes. DateTime.TryParse uses the current culture, matching
             // ToShortDateString in calFoto_SelectionChanged; an empty or malformed date is refused.
-            if (((fupFoto.PostedFile != null) 
-                        && ((string.IsNullOrEmpty(fupFoto.PostedFile.FileName) == false) 
-                        && (cusVal.IsValid == true)
-                        && DateTime.TryParse(txtData.Text, out DateTime data)))) {
+            if (fupFoto.PostedFile != null
+                        && string.IsNullOrEmpty(fupFoto.PostedFile.FileName) == false
+                        && cusVal.IsValid == true
+                        && DateTime.TryParse(txtData.Text, out DateTime data)) {
                 // Buffer is sized from ContentLength, so a zero-byte upload yields an empty array
                 // that is still inserted.
                 byte[] img = new Byte[fupFoto.PostedFile.ContentLength];
-                System.Web.HttpPostedFile _UploadedFile = fupFoto.PostedFile;
-                _UploadedFile.InputStream.Read(img, 0, fupFoto.PostedFile.ContentLength);
+                fupFoto.PostedFile.InputStream.Read(img, 0, fupFoto.PostedFile.ContentLength);
                 String cs = System.Configuration.ConfigurationManager.ConnectionStrings["ConexaoSQLFotos"].ConnectionString;
                 SqlConnection cn = new SqlConnection(cs);
                 String cmdstr = "INSERT INTO Fotos(imagem, tamanho, tipo, data, mensagem) VALUES" +
@@ -77,10 +76,10 @@ namespace Album_Fotos {
                 SqlCommand myCommand = new SqlCommand(cmdstr, cn);
                 myCommand.CommandType = System.Data.CommandType.Text;
                 myCommand.Parameters.Add("@imagem", System.Data.SqlDbType.Image, img.Length).Value = img;
-                myCommand.Parameters.AddWithValue("@tamanho", ((Int32)(img.Length)));
+                myCommand.Parameters.AddWithValue("@tamanho", img.Length);
                 // Type is derived from the file name, not the content: "a.JPG" stores "image/jpeg"
                 // and "b.png" stores "image/png".
-                myCommand.Parameters.AddWithValue("@tipo", ((String)(TipoImagem(fupFoto.PostedFile.FileName))));
+                myCommand.Parameters.AddWithValue("@tipo", TipoImagem(fupFoto.PostedFile.FileName));
                 myCommand.Parameters.AddWithValue("@data", data);
                 myCommand.Parameters.AddWithValue("@mensagem", txtMensagem.Text);
                 // The using block disposes the connection even when ExecuteNonQuery throws.
@@ -104,11 +103,11 @@ namespace Album_Fotos {
         /// lower-cased extension.
         /// </summary>
         private static string TipoImagem(string name) {
-            string extensao = name.Substring((name.LastIndexOf('.') + 1)).ToLower();
-            if (((extensao == "jpg") || (extensao == "jpeg"))) {
+            string extensao = name.Substring(name.LastIndexOf('.') + 1).ToLower();
+            if (extensao == "jpg" || extensao == "jpeg") {
                 return "image/jpeg";
             }
-            return ("image/" + extensao);
+            return "image/" + extensao;
         }
     }
 }
