@@ -75,7 +75,6 @@ Public Class Form2
                 If Not VerificarSeImagemExiste(Me.txtNomeArquivo.Text) Then
 
                     Dim fs As New FileStream(OpenFileDialog1.FileName, FileMode.Open, FileAccess.Read)
-                    Dim Filename As String = txtNomeArquivo.Text
                     Dim br As New BinaryReader(fs)
                     ' A VB array bound is the last index, so a 1000-byte file gives imagem(999),
                     ' which holds 1000 bytes. CInt limits the file to 2 GB.
@@ -184,7 +183,7 @@ Public Class Form2
         End Try
     End Sub
 
-    Private Sub App_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
+    Private Sub Form2_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
 
 
         ' Closing this form opens Form3 instead. The close itself is not cancelled.

@@ -1,5 +1,5 @@
 Namespace Album_Fotos
-' The form that Form2 opens when it closes; nothing more is known of it.
+' The form that Form2 opens when it closes.
 Public Class Form3
     Inherits System.Windows.Forms.Form
 End Class

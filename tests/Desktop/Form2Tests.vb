@@ -3,8 +3,8 @@ Imports System.Reflection
 Imports Album_Fotos
 Imports Mono.Data.Sqlite
 
-' Jobs D1-D6 through Form2 on a copy of src/AlbumFotos.mdb, put where Form2 looks for it (beside
-' the folder of the running program, less "bin"). Dialogs are answered by a timer.
+' The desktop album through Form2 on a copy of src/AlbumFotos.mdb, put where Form2 looks for it
+' (beside the folder of the running program, less "bin"). Dialogs are answered by a timer.
 Public Class Form2Tests
     Implements IDisposable
 
@@ -88,7 +88,7 @@ Public Class Form2Tests
     End Sub
 
     <Fact>
-    Public Sub D1_Lista_os_nomes_ao_iniciar()
+    Public Sub Lista_os_nomes_ao_iniciar()
         Gravar("praia", File.ReadAllBytes(figura))
         Gravar("serra", File.ReadAllBytes(figura))
         Abrir()
@@ -98,7 +98,7 @@ Public Class Form2Tests
     End Sub
 
     <Fact>
-    Public Sub D2_Procurar_mostra_a_imagem()
+    Public Sub Procurar_mostra_a_imagem()
         Abrir()
         form.txtNomeArquivo.Text = "antigo"
         Procurar()
@@ -108,7 +108,7 @@ Public Class Form2Tests
     End Sub
 
     <Fact>
-    Public Sub D3_Salvar_guarda_a_imagem_com_o_nome()
+    Public Sub Salvar_guarda_a_imagem_com_o_nome()
         Abrir()
         Procurar()
         form.btnSalvar.PerformClick()
@@ -124,7 +124,7 @@ Public Class Form2Tests
     End Sub
 
     <Fact>
-    Public Sub D4_Clicar_num_nome_mostra_a_imagem()
+    Public Sub Clicar_num_nome_mostra_a_imagem()
         Gravar("praia", File.ReadAllBytes(figura))
         Abrir()
         GetType(DataGridView).GetMethod("OnCellClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(form.dgvImagens, {New DataGridViewCellEventArgs(0, 0)})
@@ -133,7 +133,7 @@ Public Class Form2Tests
     End Sub
 
     <Fact>
-    Public Sub D5_Deletar_pelo_nome_do_InputBox()
+    Public Sub Deletar_pelo_nome_do_InputBox()
         Gravar("praia", File.ReadAllBytes(figura))
         Gravar("serra", File.ReadAllBytes(figura))
         Abrir()
@@ -148,7 +148,7 @@ Public Class Form2Tests
     End Sub
 
     <Fact>
-    Public Sub D6_Fechar_abre_o_Form3()
+    Public Sub Fechar_abre_o_Form3()
         Abrir()
         form.Close()
         Assert.False(form.Visible)

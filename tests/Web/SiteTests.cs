@@ -10,7 +10,7 @@ using System.Web;
 using System.Xml.Linq;
 using Xunit;
 
-// Jobs W1-W5 through the started site: nginx on 127.0.0.1:8080, fastcgi-mono-server4, the pages
+// The web album through the started site: nginx on 127.0.0.1:8080, fastcgi-mono-server4, the pages
 // and the SQL Server stand-in. Forms are posted back as a browser does, hidden fields included.
 public class SiteTests
 {
@@ -89,7 +89,7 @@ public class SiteTests
     }
 
     [Fact]
-    public void W1_Home_and_about_pages_with_the_menu()
+    public void Home_and_about_pages_with_the_menu()
     {
         foreach (var page in new[] { "Default.aspx", "About.aspx" })
         {
@@ -101,7 +101,7 @@ public class SiteTests
     }
 
     [Fact]
-    public void W2_Upload_stores_the_photo_with_its_message_and_date()
+    public void Upload_stores_the_photo_with_its_message_and_date()
     {
         var enviado = Enviar("praia.png", Png);
         Assert.Contains("Imagem enviado com sucesso...", enviado.Item1);
@@ -115,7 +115,7 @@ public class SiteTests
     }
 
     [Fact]
-    public void W2_Upload_refuses_another_extension_no_file_or_no_date()
+    public void Upload_refuses_another_extension_no_file_or_no_date()
     {
         Assert.Contains("Informações inválidas...", Enviar("nota.txt", Png).Item1);
         Assert.Contains("Informações inválidas...", Enviar("", null).Item1);
@@ -124,7 +124,7 @@ public class SiteTests
     }
 
     [Fact]
-    public void W3_Gallery_lists_every_photo()
+    public void Gallery_lists_every_photo()
     {
         Enviar("praia.gif", Png);
         var id = Fotos().Single()[0];
@@ -135,7 +135,7 @@ public class SiteTests
     }
 
     [Fact]
-    public void W4_Picture_gives_the_stored_bytes_with_a_safe_type()
+    public void Picture_gives_the_stored_bytes_with_a_safe_type()
     {
         using (var sql = Conectar())
             foreach (var tipo in new[] { "image/png", "image/svg+xml" })
@@ -159,7 +159,7 @@ public class SiteTests
     }
 
     [Fact]
-    public void W5_Global_asax_registers_Album_Fotos_Global()
+    public void Global_asax_registers_Album_Fotos_Global()
     {
         string asax = File.ReadAllText(Path.Combine(Web, "Global.asax"));
         var tipo = typeof(Album_Fotos.Global).Assembly.GetType(Regex.Match(asax, "Inherits=\"([^\"]+)\"").Groups[1].Value);
